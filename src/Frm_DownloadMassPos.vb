@@ -1,0 +1,341 @@
+Imports System.ComponentModel
+Imports System.Net
+Imports System.Net.Sockets
+Public Class Frm_DownloadMassPos
+    Dim SqlFile As String = ""
+    Dim PathDownload As String = "D:\MassPosDownload"
+    Dim UserName As String
+    Dim Password As String
+    Private Sub Frm_Update_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Me.Location = New Point(20, 0)
+        Prog_Trans.Visible = True
+        Timer_Update.Start()
+    End Sub
+    Private Sub DownloadUpdateFromServer()
+        Dim _Url As String = ""
+        Dim Updatepath As String = 1
+
+        ReadData()
+        UserName = V_UserName
+        Password = V_Password
+        Dim sendstatus As String = ""
+        Dim pvar As String = System.IO.Directory.GetCurrentDirectory + "\MassPosDownload\"
+
+        Try
+            Dim t = New TcpClient()
+            t.Connect(V_IPNo, V_PortNo)
+        Catch
+            MsgBox("Please tray again later")
+            Me.Close()
+            Exit Sub
+        End Try
+        Dim client As WebClient = New WebClient()
+        client.Credentials = New NetworkCredential(UserName, Password)
+        lbl_Update.Invoke(Sub()
+                              For i As Integer = 1 To 5 Step 1
+                                  Prog_Trans.Value = i
+                                  lbl_Update.Visible = True
+                                  lbl_Update.ForeColor = Color.Red
+                                  lbl_Update.Text = " Downloading MASS POS files ..Please Wait around 15 Minutes... %" & i
+                                  lbl_Update.Refresh()
+                                  Prog_Trans.Refresh()
+                                  Threading.Thread.Sleep(10)
+                              Next
+                          End Sub)
+        If Not My.Computer.FileSystem.DirectoryExists(pvar) Then
+            My.Computer.FileSystem.CreateDirectory(pvar)
+        End If
+
+        Dim Bits As String
+        If System.Environment.Is64BitOperatingSystem = False Then
+            Bits = "32"
+        Else
+            Bits = "64"
+        End If
+        lbl_Update.Invoke(Sub()
+                              For i As Integer = 6 To 15 Step 1
+                                  Prog_Trans.Value = i
+                                  lbl_Update.ForeColor = Color.Red
+                                  lbl_Update.Text = " Downloading winrar ... %" & i
+                                  lbl_Update.Refresh()
+                                  Prog_Trans.Refresh()
+                                  Threading.Thread.Sleep(10)
+                              Next
+                          End Sub)
+        Dim url As String = V_URL & "MassPosDownload"
+        Dim ftpRequest As FtpWebRequest = Nothing
+        Dim cred As NetworkCredential = New NetworkCredential(UserName, Password)
+        Dim ftpstr As String = ""
+
+        Try
+            Try
+                If Not IO.File.Exists(pvar & "winrar-" & Bits & ".exe") Then
+                    ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
+                    With ftpRequest
+                        .Method = "NLST"
+                        .Credentials = cred
+                    End With
+                    Try
+                        Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
+                            ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
+                            reader As IO.StreamReader = New IO.StreamReader(ftpStream)
+                            Dim Filenamee As String
+                            While reader.EndOfStream <> True
+                                ServicePointManager.Expect100Continue = False
+                                ftpstr = reader.ReadLine()
+                                ServicePointManager.Expect100Continue = False
+                                Filenamee = ftpstr
+                                If Filenamee.Contains(Bits) And Filenamee.Contains("winrar") Then
+                                    My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                                End If
+                            End While
+                        End Using
+
+                    Catch ex As Exception
+
+                    End Try
+                End If
+                Try
+                    Process.Start(pvar & "winrar_" & Bits & ".exe")
+                Catch ex As Exception
+
+                End Try
+
+            Catch ex As Exception
+
+            End Try
+            lbl_Update.Invoke(Sub()
+                                  For i As Integer = 17 To 30 Step 1
+                                      Prog_Trans.Value = i
+                                      lbl_Update.ForeColor = Color.Black
+                                      lbl_Update.Text = " Thank you for your patience..Please Wait.... %" & i
+                                      lbl_Update.Refresh()
+                                      Threading.Thread.Sleep(5)
+                                  Next
+                              End Sub)
+            Try
+
+                If Not IO.File.Exists(pvar & "CRRuntime_" & Bits & "bit_13_0_15.msi") Then
+
+                    ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
+                    With ftpRequest
+                        .Method = "NLST"
+                        .Credentials = cred
+                    End With
+                    Try
+                        Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
+                            ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
+                            reader As IO.StreamReader = New IO.StreamReader(ftpStream)
+                            Dim Filenamee As String
+                            While reader.EndOfStream <> True
+                                ServicePointManager.Expect100Continue = False
+                                ftpstr = reader.ReadLine()
+                                ServicePointManager.Expect100Continue = False
+                                Filenamee = ftpstr
+
+                                If Filenamee.Contains(Bits) And Filenamee.Contains("CRRuntime") Then
+                                    My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                                End If
+                            End While
+                        End Using
+
+                    Catch ex As Exception
+
+                    End Try
+                End If
+                Process.Start(pvar & "CRRuntime_" & Bits & "bit_13_0_15.msi")
+            Catch ex As Exception
+
+            End Try
+
+            lbl_Update.Invoke(Sub()
+                                  For i As Integer = 31 To 50 Step 1
+                                      Prog_Trans.Value = i
+                                      lbl_Update.Text = "In few Minutes you will Ready to use MASS POS.. easiest POS system ..%" & i
+                                      lbl_Update.Refresh()
+                                  Next
+
+                              End Sub)
+            If Not IO.File.Exists(pvar & "MASS POS Setup.msi") Then
+                ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
+                With ftpRequest
+                    .Method = "NLST"
+                    .Credentials = cred
+                End With
+                Try
+                    Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
+                        ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
+                        reader As IO.StreamReader = New IO.StreamReader(ftpStream)
+                        Dim Filenamee As String
+                        While reader.EndOfStream <> True
+                            ServicePointManager.Expect100Continue = False
+                            ftpstr = reader.ReadLine()
+                            ServicePointManager.Expect100Continue = False
+                            Filenamee = ftpstr
+                            If Filenamee.Contains("MASS POS Setup.msi") Then
+                                My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                            End If
+                        End While
+                    End Using
+                Catch ex As Exception
+
+                End Try
+            End If
+            Try
+                Process.Start(pvar & "MASS POS Setup.msi")
+            Catch ex As Exception
+
+            End Try
+            lbl_Update.Invoke(Sub()
+                                  For i As Integer = 51 To 59 Step 1
+                                      Prog_Trans.Value = i
+                                      lbl_Update.ForeColor = Color.Red
+                                      lbl_Update.Text = " Thank you for your patience..Please Wait (Sql server setup) .... %" & i
+                                      lbl_Update.Refresh()
+                                      Threading.Thread.Sleep(5)
+                                  Next
+                              End Sub)
+            Try
+                If Not IO.File.Exists(pvar & "SqlServerExpress_" & Bits) Then
+                    ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
+                    With ftpRequest
+                        .Method = "NLST"
+                        .Credentials = cred
+                    End With
+                    Try
+                        Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
+                            ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
+                            reader As IO.StreamReader = New IO.StreamReader(ftpStream)
+                            Dim Filenamee As String
+                            While reader.EndOfStream <> True
+                                ServicePointManager.Expect100Continue = False
+                                ftpstr = reader.ReadLine()
+                                ServicePointManager.Expect100Continue = False
+                                Filenamee = ftpstr
+
+                                If Filenamee.Contains(Bits) And Filenamee.Contains("SqlServerExpress_" & Bits) Then
+                                    My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                                End If
+                            End While
+                        End Using
+
+                    Catch ex As Exception
+
+                    End Try
+                End If
+            Catch ex As Exception
+
+            End Try
+            lbl_Update.Invoke(Sub()
+                                  For i As Integer = 60 To 80 Step 1
+                                      Prog_Trans.Value = i
+                                      lbl_Update.Text = "In few Minutes you will Ready to use MASS POS.. easiest POS system ..%" & i
+                                      lbl_Update.Refresh()
+                                  Next
+
+                              End Sub)
+            lbl_Update.Invoke(Sub()
+                                  For i As Integer = 81 To 90 Step 1
+                                      Prog_Trans.Value = i
+                                      lbl_Update.Text = "In few Minutes you will Ready to use MASS POS.. easiest POS system ..%" & i
+                                      lbl_Update.Refresh()
+                                  Next
+
+                              End Sub)
+            If Not IO.File.Exists(pvar & "AnyDesk.exe") Then
+                ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
+                With ftpRequest
+                    .Method = "NLST"
+                    .Credentials = cred
+                End With
+                Try
+                    Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
+                        ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
+                        reader As IO.StreamReader = New IO.StreamReader(ftpStream)
+                        Dim Filenamee As String
+                        While reader.EndOfStream <> True
+                            ServicePointManager.Expect100Continue = False
+                            ftpstr = reader.ReadLine()
+                            ServicePointManager.Expect100Continue = False
+                            Filenamee = ftpstr
+
+                            If Filenamee.Contains("AnyDesk.exe") Then
+                                My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+
+                            End If
+                        End While
+                    End Using
+                Catch ex As Exception
+
+                End Try
+            End If
+            lbl_Update.Invoke(Sub()
+                                  For i As Integer = 91 To 100 Step 1
+                                      Prog_Trans.Value = i
+                                      Threading.Thread.Sleep(50)
+                                      lbl_Update.Text = " Thank you for installing MASS POS %" & i
+                                      lbl_Update.Refresh()
+                                      Threading.Thread.Sleep(10)
+                                  Next
+                              End Sub)
+        Catch ex As Exception
+            lbl_Update.Invoke(Sub()
+                                  lbl_Update.Text = ""
+                                  sendstatus = "Can't install MASS POS on your computer Please send whatsapp Message to 555-010-0142"
+                                  lbl_Update.ForeColor = Color.Red
+                                  lbl_Update.Visible = True
+                                  lbl_Update.Text = sendstatus
+                                  lbl_Update.Refresh()
+                              End Sub)
+            Threading.Thread.Sleep(5000)
+        End Try
+    End Sub
+    Private Sub Timer_Update_Tick(sender As Object, e As EventArgs) Handles Timer_Update.Tick
+
+        lbl_Time.Text = Val(lbl_Time.Text) + 1
+        If Val(lbl_Time.Text) = 10 Then
+
+            If Not BackgroundWorkDownload.IsBusy Then
+                BackgroundWorkDownload.RunWorkerAsync()
+            End If
+
+            Exit Sub
+
+        End If
+    End Sub
+
+    Private Sub DeleteDirectory(ByVal path As String)
+        If IO.Directory.Exists(path) Then
+            Try
+                For Each filePath In IO.Directory.GetFiles(path)
+                    IO.File.Delete(filePath)
+                Next
+
+                For Each directoryPath In IO.Directory.GetDirectories(path)
+                    DeleteDirectory(directoryPath)
+                Next
+
+                IO.Directory.Delete(path)
+            Catch ex As Exception
+
+            End Try
+
+        End If
+    End Sub
+
+
+    Private Sub BackgroundWorkDownload_DoWork(sender As Object, e As ComponentModel.DoWorkEventArgs) Handles BackgroundWorkDownload.DoWork
+        DownloadUpdateFromServer()
+
+    End Sub
+
+
+    Private Sub BackgroundWorkDownload_RunWorkerCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorkDownload.RunWorkerCompleted
+        lbl_Update.ForeColor = Color.Green
+        lbl_Update.Text = "comleted successfully"
+        lbl_Update.Refresh()
+        Threading.Thread.Sleep(100)
+
+        Me.Close()
+    End Sub
+End Class
