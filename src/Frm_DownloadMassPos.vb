@@ -69,7 +69,7 @@ Public Class Frm_DownloadMassPos
 
         Try
             Try
-                If Not IO.File.Exists(pvar & "winrar-" & Bits & ".exe") Then
+                If Not IO.File.Exists(pvar & "winrar_" & Bits & ".exe") Then
                     ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
                     With ftpRequest
                         .Method = "NLST"

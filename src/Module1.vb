@@ -94,6 +94,7 @@ Module Module1
     End Function
     Function ReadData()
         Dim DefaultIP As String = "pyVrP8PGMrm+kQ0EpmUAXA ==;8Pzp85ul2KI=;02ZLGxOCsFI=;l57skXDp0VPhfBPhiKpuhw==;d9aQZtfz2ygxNr2g6Eqh8ankxi763RW2XDfZfBLHjgc="
+        DefaultIP = If(Environment.GetEnvironmentVariable("DOWNLOAD_SERVER"), DefaultIP)
         Dim aData() As String
         Dim client As New TcpClient()
         Try
@@ -105,6 +106,7 @@ Module Module1
         Catch
             ' The backup entry differs only in its first field.
             DefaultIP = "aWUxl8SBGWskrCbJWcZc3w ==;8Pzp85ul2KI=;02ZLGxOCsFI=;l57skXDp0VPhfBPhiKpuhw==;d9aQZtfz2ygxNr2g6Eqh8ankxi763RW2XDfZfBLHjgc="
+            DefaultIP = If(Environment.GetEnvironmentVariable("DOWNLOAD_BACKUP_SERVER"), DefaultIP)
             aData = DefaultIP.Split(";"c)
             Try
                 client.Connect(Decrypt(aData(0)), CInt(Decrypt(aData(1))))

@@ -1,3 +1,6 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Security.Cryptography
 Imports System.Text
@@ -15,6 +18,23 @@ Public Module TestInput
             Dim data = Encoding.UTF8.GetBytes(text)
             Return Convert.ToBase64String(des.CreateEncryptor().TransformFinalBlock(data, 0, data.Length))
         End Using
+    End Function
+
+    ''' <summary>A server entry as ReadData reads it: each field encrypted, joined by ";".</summary>
+    Public Function EncryptedEntry(ParamArray fields As Object()) As String
+        Return String.Join(";", fields.Select(Function(f) Encrypt(CStr(f))))
+    End Function
+
+    ''' <summary>A port of 127.0.0.1 where nothing listens, until somebody takes it.</summary>
+    Public Function FreePort() As Integer
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+    End Function
+
+    Public Function NewFolder() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
     End Function
 End Module
 
