@@ -24,9 +24,10 @@ Public Class Frm_DownloadMassPos
         Try
             Dim t = New TcpClient()
             t.Connect(V_IPNo, V_PortNo)
+            t.Close()
         Catch
             MsgBox("Please tray again later")
-            Me.Close()
+            Me.Invoke(Sub() Me.Close())
             Exit Sub
         End Try
         Dim client As WebClient = New WebClient()
@@ -178,7 +179,7 @@ Public Class Frm_DownloadMassPos
                         End While
                     End Using
                 Catch ex As Exception
-
+                    Throw
                 End Try
             End If
             Try
@@ -288,6 +289,7 @@ Public Class Frm_DownloadMassPos
                                   lbl_Update.Refresh()
                               End Sub)
             Threading.Thread.Sleep(5000)
+            Throw
         End Try
     End Sub
     Private Sub Timer_Update_Tick(sender As Object, e As EventArgs) Handles Timer_Update.Tick
@@ -331,10 +333,12 @@ Public Class Frm_DownloadMassPos
 
 
     Private Sub BackgroundWorkDownload_RunWorkerCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorkDownload.RunWorkerCompleted
-        lbl_Update.ForeColor = Color.Green
-        lbl_Update.Text = "comleted successfully"
-        lbl_Update.Refresh()
-        Threading.Thread.Sleep(100)
+        If e.Error Is Nothing Then
+            lbl_Update.ForeColor = Color.Green
+            lbl_Update.Text = "comleted successfully"
+            lbl_Update.Refresh()
+            Threading.Thread.Sleep(100)
+        End If
 
         Me.Close()
     End Sub

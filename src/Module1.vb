@@ -124,6 +124,7 @@ Module Module1
             V_Password = Decrypt(aData(3))
             V_URL = Decrypt(aData(4))
         End If
+        client.Close()
         Return DefaultIP
     End Function
 End Module

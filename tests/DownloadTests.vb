@@ -69,6 +69,22 @@ Public Class DownloadTests
         End Using
         ' One listing and one download for each missing package, none for the one already there.
         Assert.Equal(2 * 4, ftp.Log.Where(Function(line) line IsNot Nothing AndAlso line.Contains("logged in")).Count())
+
+        ' When the main setup can't be fetched, the form closes showing the failure, not success.
+        Using failing As New FtpStandIn()
+            Dim form As New Frm_DownloadMassPos()
+            Dim shown = ""
+            AddHandler form.FormClosing, Sub() shown = form.lbl_Update.Text
+            Try
+                Directory.SetCurrentDirectory(NewFolder())
+                Environment.SetEnvironmentVariable("DOWNLOAD_SERVER", EncryptedEntry("127.0.0.1", failing.Port, "user", "password", $"ftp://127.0.0.1:{failing.Port}/missing/"))
+                Application.Run(form)
+            Finally
+                Directory.SetCurrentDirectory(home)
+                Environment.SetEnvironmentVariable("DOWNLOAD_SERVER", Nothing)
+            End Try
+            Assert.StartsWith("Can't install MASS POS", shown)
+        End Using
     End Sub
 
     <Fact>
