@@ -16,8 +16,8 @@ Module Module1
     Public V_Password = "0Rtx2OwggYxFi5RsPMJO0o=="
     Public V_URL = "d9aQZtfz2ygxNr2g6Eqh8cUCrUtQ04x5bXIQ1cnT/ MnDwCFwQtzm7WLs20LA7Bi5"
     Public Function Decrypt(ByVal myText As String) As String
-        'eryption service provider
-        Dim rijndael As New TripleDESCryptoServiceProvider()
+        'Encryption service provider
+        Dim tripleDes As New TripleDESCryptoServiceProvider()
         'Encoding used to convert as bytes
         Dim encode As New UTF8Encoding()
         ' MD5 of the key gives 16 bytes, a two-key TripleDES key. The 8-byte IV matches the 64-bit
@@ -32,19 +32,17 @@ Module Module1
             End If
             Dim oByteData As Byte() = Convert.FromBase64String(myText)
             'the key hold the value that was hashed by our MD5CryptoServiceProvider, which is then used to decrypt the given string (the key used to encrypt this string must be exactly the same as what was used to encrypt it) 
-            rijndael.Key = MD5Hasher.ComputeHash(encode.GetBytes(cryptKey))
-            rijndael.IV = cryptIV
+            tripleDes.Key = MD5Hasher.ComputeHash(encode.GetBytes(cryptKey))
+            tripleDes.IV = cryptIV
             'Will return the value decrypted
 
             'Decrypt has two important settings: 
             '1. Which string to be decrypted
             '2. Where to start the decryption. In this case from 0. 
 
-            'eryptor.TransformFinalBlock icode.GetString(...) converts the bytes decrypted by Decryptor.TransformFinalBlock to a string
-            Dim decryptor As ICryptoTransform = rijndael.CreateDecryptor
-            Dim result As String = encode.GetString(decryptor.TransformFinalBlock(oByteData, 0, oByteData.Length))
-
-            Return result
+            'encode.GetString(...) converts the bytes decrypted by decryptor.TransformFinalBlock to a string
+            Dim decryptor As ICryptoTransform = tripleDes.CreateDecryptor
+            Return encode.GetString(decryptor.TransformFinalBlock(oByteData, 0, oByteData.Length))
         Catch ex As System.Exception
             Return ""
         End Try
@@ -70,7 +68,7 @@ Module Module1
             Return ConnectionString
         End Get
     End Property
-    Function TestConniction() As Boolean
+    Function TestConnection() As Boolean
         Dim S As New SqlConnection
         ' Only the exact text "Timeout=45" is replaced, so an unreachable database reports failure
         ' sooner.
