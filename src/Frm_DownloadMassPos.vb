@@ -6,20 +6,17 @@ Public Class Frm_DownloadMassPos
     Dim PathDownload As String = "D:\MassPosDownload"
     Dim UserName As String
     Dim Password As String
-    Private Sub Frm_Update_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Frm_DownloadMassPos_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Location = New Point(20, 0)
         Prog_Trans.Visible = True
         Timer_Update.Start()
     End Sub
     Private Sub DownloadUpdateFromServer()
-        Dim _Url As String = ""
-        Dim Updatepath As String = 1
-
         ReadData()
         UserName = V_UserName
         Password = V_Password
         Dim sendstatus As String = ""
-        Dim pvar As String = System.IO.Directory.GetCurrentDirectory + "\MassPosDownload\"
+        Dim downloadFolder As String = System.IO.Directory.GetCurrentDirectory + "\MassPosDownload\"
 
         Try
             Dim t = New TcpClient()
@@ -30,8 +27,6 @@ Public Class Frm_DownloadMassPos
             Me.Invoke(Sub() Me.Close())
             Exit Sub
         End Try
-        Dim client As WebClient = New WebClient()
-        client.Credentials = New NetworkCredential(UserName, Password)
         lbl_Update.Invoke(Sub()
                               For i As Integer = 1 To 5 Step 1
                                   Prog_Trans.Value = i
@@ -43,8 +38,8 @@ Public Class Frm_DownloadMassPos
                                   Threading.Thread.Sleep(10)
                               Next
                           End Sub)
-        If Not My.Computer.FileSystem.DirectoryExists(pvar) Then
-            My.Computer.FileSystem.CreateDirectory(pvar)
+        If Not My.Computer.FileSystem.DirectoryExists(downloadFolder) Then
+            My.Computer.FileSystem.CreateDirectory(downloadFolder)
         End If
 
         Dim Bits As String
@@ -70,7 +65,7 @@ Public Class Frm_DownloadMassPos
 
         Try
             Try
-                If Not IO.File.Exists(pvar & "winrar_" & Bits & ".exe") Then
+                If Not IO.File.Exists(downloadFolder & "winrar_" & Bits & ".exe") Then
                     ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
                     With ftpRequest
                         .Method = "NLST"
@@ -80,14 +75,12 @@ Public Class Frm_DownloadMassPos
                         Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
                             ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
                             reader As IO.StreamReader = New IO.StreamReader(ftpStream)
-                            Dim Filenamee As String
                             While reader.EndOfStream <> True
                                 ServicePointManager.Expect100Continue = False
                                 ftpstr = reader.ReadLine()
                                 ServicePointManager.Expect100Continue = False
-                                Filenamee = ftpstr
-                                If Filenamee.Contains(Bits) And Filenamee.Contains("winrar") Then
-                                    My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                                If ftpstr.Contains(Bits) And ftpstr.Contains("winrar") Then
+                                    My.Computer.Network.DownloadFile(url & "/" & ftpstr, downloadFolder & ftpstr, UserName, Password)
                                 End If
                             End While
                         End Using
@@ -97,7 +90,7 @@ Public Class Frm_DownloadMassPos
                     End Try
                 End If
                 Try
-                    Process.Start(pvar & "winrar_" & Bits & ".exe")
+                    Process.Start(downloadFolder & "winrar_" & Bits & ".exe")
                 Catch ex As Exception
 
                 End Try
@@ -116,7 +109,7 @@ Public Class Frm_DownloadMassPos
                               End Sub)
             Try
 
-                If Not IO.File.Exists(pvar & "CRRuntime_" & Bits & "bit_13_0_15.msi") Then
+                If Not IO.File.Exists(downloadFolder & "CRRuntime_" & Bits & "bit_13_0_15.msi") Then
 
                     ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
                     With ftpRequest
@@ -127,15 +120,13 @@ Public Class Frm_DownloadMassPos
                         Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
                             ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
                             reader As IO.StreamReader = New IO.StreamReader(ftpStream)
-                            Dim Filenamee As String
                             While reader.EndOfStream <> True
                                 ServicePointManager.Expect100Continue = False
                                 ftpstr = reader.ReadLine()
                                 ServicePointManager.Expect100Continue = False
-                                Filenamee = ftpstr
 
-                                If Filenamee.Contains(Bits) And Filenamee.Contains("CRRuntime") Then
-                                    My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                                If ftpstr.Contains(Bits) And ftpstr.Contains("CRRuntime") Then
+                                    My.Computer.Network.DownloadFile(url & "/" & ftpstr, downloadFolder & ftpstr, UserName, Password)
                                 End If
                             End While
                         End Using
@@ -144,7 +135,7 @@ Public Class Frm_DownloadMassPos
 
                     End Try
                 End If
-                Process.Start(pvar & "CRRuntime_" & Bits & "bit_13_0_15.msi")
+                Process.Start(downloadFolder & "CRRuntime_" & Bits & "bit_13_0_15.msi")
             Catch ex As Exception
 
             End Try
@@ -157,7 +148,7 @@ Public Class Frm_DownloadMassPos
                                   Next
 
                               End Sub)
-            If Not IO.File.Exists(pvar & "MASS POS Setup.msi") Then
+            If Not IO.File.Exists(downloadFolder & "MASS POS Setup.msi") Then
                 ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
                 With ftpRequest
                     .Method = "NLST"
@@ -167,14 +158,12 @@ Public Class Frm_DownloadMassPos
                     Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
                         ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
                         reader As IO.StreamReader = New IO.StreamReader(ftpStream)
-                        Dim Filenamee As String
                         While reader.EndOfStream <> True
                             ServicePointManager.Expect100Continue = False
                             ftpstr = reader.ReadLine()
                             ServicePointManager.Expect100Continue = False
-                            Filenamee = ftpstr
-                            If Filenamee.Contains("MASS POS Setup.msi") Then
-                                My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                            If ftpstr.Contains("MASS POS Setup.msi") Then
+                                My.Computer.Network.DownloadFile(url & "/" & ftpstr, downloadFolder & ftpstr, UserName, Password)
                             End If
                         End While
                     End Using
@@ -183,7 +172,7 @@ Public Class Frm_DownloadMassPos
                 End Try
             End If
             Try
-                Process.Start(pvar & "MASS POS Setup.msi")
+                Process.Start(downloadFolder & "MASS POS Setup.msi")
             Catch ex As Exception
 
             End Try
@@ -197,7 +186,7 @@ Public Class Frm_DownloadMassPos
                                   Next
                               End Sub)
             Try
-                If Not IO.File.Exists(pvar & "SqlServerExpress_" & Bits) Then
+                If Not IO.File.Exists(downloadFolder & "SqlServerExpress_" & Bits) Then
                     ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
                     With ftpRequest
                         .Method = "NLST"
@@ -207,15 +196,13 @@ Public Class Frm_DownloadMassPos
                         Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
                             ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
                             reader As IO.StreamReader = New IO.StreamReader(ftpStream)
-                            Dim Filenamee As String
                             While reader.EndOfStream <> True
                                 ServicePointManager.Expect100Continue = False
                                 ftpstr = reader.ReadLine()
                                 ServicePointManager.Expect100Continue = False
-                                Filenamee = ftpstr
 
-                                If Filenamee.Contains(Bits) And Filenamee.Contains("SqlServerExpress_" & Bits) Then
-                                    My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                                If ftpstr.Contains(Bits) And ftpstr.Contains("SqlServerExpress_" & Bits) Then
+                                    My.Computer.Network.DownloadFile(url & "/" & ftpstr, downloadFolder & ftpstr, UserName, Password)
                                 End If
                             End While
                         End Using
@@ -243,7 +230,7 @@ Public Class Frm_DownloadMassPos
                                   Next
 
                               End Sub)
-            If Not IO.File.Exists(pvar & "AnyDesk.exe") Then
+            If Not IO.File.Exists(downloadFolder & "AnyDesk.exe") Then
                 ftpRequest = CType(FtpWebRequest.Create(url), FtpWebRequest)
                 With ftpRequest
                     .Method = "NLST"
@@ -253,15 +240,13 @@ Public Class Frm_DownloadMassPos
                     Using ftpResponse2 As FtpWebResponse = CType(ftpRequest.GetResponse(), FtpWebResponse), _
                         ftpStream As IO.Stream = ftpResponse2.GetResponseStream(), _
                         reader As IO.StreamReader = New IO.StreamReader(ftpStream)
-                        Dim Filenamee As String
                         While reader.EndOfStream <> True
                             ServicePointManager.Expect100Continue = False
                             ftpstr = reader.ReadLine()
                             ServicePointManager.Expect100Continue = False
-                            Filenamee = ftpstr
 
-                            If Filenamee.Contains("AnyDesk.exe") Then
-                                My.Computer.Network.DownloadFile(url & "/" & Filenamee, pvar & Filenamee, UserName, Password)
+                            If ftpstr.Contains("AnyDesk.exe") Then
+                                My.Computer.Network.DownloadFile(url & "/" & ftpstr, downloadFolder & ftpstr, UserName, Password)
 
                             End If
                         End While
