@@ -89,8 +89,7 @@ Public Class DownloadTests
 
     <Fact>
     Public Sub ReadDataTakesTheBackupOrKeepsTheFields()
-        Dim deadPort = FreePort()
-        Dim dead = EncryptedEntry("127.0.0.1", deadPort, "u", "p", "ftp://127.0.0.1/")
+        Dim dead = EncryptedEntry("127.0.0.1", FreePort(), "u", "p", "ftp://127.0.0.1/")
         Using ftp As New FtpStandIn()
             Try
                 Environment.SetEnvironmentVariable("DOWNLOAD_SERVER", dead)
